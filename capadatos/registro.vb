@@ -9,6 +9,8 @@ Namespace samm_datos
     Public MustInherit Class registro
 
         Private a_str_tabla As String
+        ''' <summary>The id the row was loaded with, for records that declare no a_int_id.</summary>
+        Private a_int_idFila As Integer
 
         Protected Sub New(ByVal p_str_tabla As String)
             a_str_tabla = p_str_tabla
@@ -16,6 +18,7 @@ Namespace samm_datos
 
         ''' <summary>Loads the row of that id; an id with no row leaves the defaults.</summary>
         Protected Sub s_cargar(ByVal p_int_id As Integer)
+            a_int_idFila = p_int_id
             Dim l_dtt As DataTable = conexion.f_dtt_consultar("select * from [" & a_str_tabla & "] where id=@p0", p_int_id)
             If l_dtt.Rows.Count = 0 Then Return
             For Each l_pro As PropertyInfo In f_pro_columnas(l_dtt.Columns)
@@ -54,7 +57,8 @@ Namespace samm_datos
                     l_str_sql &= IIf(l_str_sql = "", "", ",") & "[" & f_str_columna(l_pro) & "]=@p" & l_obj_valores.Count
                     l_obj_valores.Add(l_pro.GetValue(Me, Nothing))
                 Next
-                l_obj_valores.Add(Me.GetType().GetProperty("a_int_id").GetValue(Me, Nothing))
+                Dim l_pro_id As PropertyInfo = Me.GetType().GetProperty("a_int_id")
+                l_obj_valores.Add(If(l_pro_id Is Nothing, a_int_idFila, l_pro_id.GetValue(Me, Nothing)))
                 conexion.f_int_ejecutar("update [" & a_str_tabla & "] set " & l_str_sql & " where id=@p" & (l_obj_valores.Count - 1), l_obj_valores.ToArray())
                 Return ""
             Catch ex As Exception
