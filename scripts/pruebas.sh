@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds everything and runs the tests: builds samm.sln and tests/pruebas.vbproj, starts the site in
+# Builds everything and runs the tests: builds src/sammcomponentes.vbproj and tests/pruebas.vbproj, starts the site in
 # the background on a free port (scripts/iniciar.sh, a fresh src/App_Data/samm.db), runs the xunit
 # console runner under Mono from tests/, stops the site and exits with the runner's code.
 # The tests get SAMM_URL (the site's address) and SAMM_DB (the database file's absolute path).
@@ -7,7 +7,7 @@ set -uo pipefail
 raiz=$(cd "$(dirname "$0")/.." && pwd)
 cd "$raiz"
 
-dotnet build samm.sln -nologo -v q || exit 1
+dotnet build src/sammcomponentes.vbproj -nologo -v q || exit 1
 if [ ! -f tests/pruebas.vbproj ]; then
   echo "pruebas.sh: no tests/pruebas.vbproj yet; the build passed, no test was run"
   exit 0
