@@ -34,6 +34,8 @@ Namespace samm_datos
             Using l_dbc As DbConnection = f_dbc_abrir()
                 Using l_cmd As DbCommand = f_cmd_crear(l_dbc, p_str_sql, p_obj_parametros)
                     l_dtt.Load(l_cmd.ExecuteReader())
+                    ' Load takes the table's keys from the reader; callers add rows of their own to the result.
+                    l_dtt.Constraints.Clear()
                 End Using
             End Using
             Return l_dtt

@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts the site: builds it, makes src/App_Data/samm.db afresh (src/App_Data/samm.sql, then the demo
-# rows of tests/datos.sql), empties the mail pickup folder, and serves src/ with Mono's
+# rows of tests/datos.sql), empties the mail pickup folder and the files folder archivos/, and serves src/ with Mono's
 # fastcgi-mono-server4 behind nginx on 127.0.0.1:$PUERTO (default 8080) until Ctrl-C or SIGTERM.
 # SAMM_SIN_COMPILAR=1 skips the build (the test script has built already).
 set -euo pipefail
@@ -19,7 +19,7 @@ db=$src/App_Data/samm.db
 rm -f "$db" "$db-journal" "$db-wal" "$db-shm"
 sqlite3 -bail "$db" < "$src/App_Data/samm.sql"
 if [ -f "$raiz/tests/datos.sql" ]; then sqlite3 -bail "$db" < "$raiz/tests/datos.sql"; fi
-rm -rf "$src/App_Data/correo"
+rm -rf "$src/App_Data/correo" "$src/archivos"
 mkdir -p "$src/App_Data/correo" "$src/archivos/temp"
 
 tmp=$(mktemp -d /tmp/samm-sitio.XXXXXX)

@@ -389,7 +389,7 @@ Partial Public Class controles_doc_pop_cambiarEstado
             For Each li_Adjunto As ListItem In cbl_adjuntos.Items
                 If li_Adjunto.Selected = True Then
                     If (li_Adjunto.Value.IndexOf(f_str_sitioWeb()) <> -1) Then
-                        arrRutasArchivosAdjuntos.Add(HttpContext.Current.Server.MapPath("../../archivos/temp/") & li_Adjunto.Text)
+                        arrRutasArchivosAdjuntos.Add(HttpContext.Current.Server.MapPath("../../archivos/temp/") & li_Adjunto.Text.Split(">")(1).Split("<")(0))
                     Else
                         ' The item text holds markup, and the name is the text between the first
                         ' ">" and the next "<", e.g. "<a href=...>plano.pdf</a>" gives

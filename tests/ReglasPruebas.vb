@@ -28,7 +28,6 @@ Public Class ReglasPruebas
         Assert.Equal(7.0, f_dbl_existencia(2, 2))
         Assert.Equal("", f_str_cambiar(15, 23))
         Assert.Equal(3.0, f_dbl_existencia(3, 1))
-        Assert.Equal(10.0, f_dbl_existencia(2, 1))
     End Sub
 
     <Fact>

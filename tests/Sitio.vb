@@ -15,9 +15,9 @@ Public Class Sitio
 
     Public Shared ReadOnly Property a_str_base As String = If(Environment.GetEnvironmentVariable("SAMM_URL"), "http://127.0.0.1:8080")
 
-    ''' <summary>Opens the document page with that pop-up, as user 1 unless another is given.</summary>
-    Public Sub New(ByVal p_int_documento As Integer, ByVal p_str_pop As String, Optional ByVal p_int_usuario As Integer = 1)
-        a_str_url = a_str_base & "/forms/doc/documento.aspx?d=" & p_int_documento & "&pop=" & p_str_pop & "&u=" & p_int_usuario
+    ''' <summary>Opens the document page with that pop-up, as user 1 unless another is given, opened with "id" or the parameter given.</summary>
+    Public Sub New(ByVal p_int_documento As Integer, ByVal p_str_pop As String, Optional ByVal p_int_usuario As Integer = 1, Optional ByVal p_str_parametro As String = Nothing)
+        a_str_url = a_str_base & "/forms/doc/documento.aspx?d=" & Uri.EscapeDataString(If(p_str_parametro, CStr(p_int_documento))) & "&pop=" & p_str_pop & "&u=" & p_int_usuario
         a_str_html = a_cli.GetStringAsync(a_str_url).Result
     End Sub
 
@@ -60,6 +60,9 @@ Public Class Sitio
         Next
         For l_int As Integer = 0 To p_str_campos.Length - 1 Step 2
             Dim l_str_nombre As String = f_str_nombre(p_str_campos(l_int))
+            Dim l_mat As Match = Regex.Match(a_str_html, "<input[^>]*name=""" & Regex.Escape(l_str_nombre) & """[^>]*>")
+            ' A box is checked with its own value, as a browser sends it.
+            If p_str_campos(l_int + 1) = "on" AndAlso f_str_atributo(l_mat.Value, "value") IsNot Nothing Then p_str_campos(l_int + 1) = f_str_atributo(l_mat.Value, "value")
             If p_str_campos(l_int + 1) Is Nothing Then l_dic.Remove(l_str_nombre) Else l_dic(l_str_nombre) = p_str_campos(l_int + 1)
         Next
         l_dic(f_str_nombre(p_str_boton) & ".x") = "5"

@@ -20,7 +20,8 @@
 --   17 salida with an item without warehouse: "@"          18 entrada with an item without warehouse: "#"
 --   19 entrada in USD -> CER with a typed rate (role 1 also updates the currency's rate)
 --   20 OT (subtype 2) -> CER with mail, print format 1 and attachments, the format copied to the folder
---   21 OT (subtype 2) -> CER, print format kept as gen_archivo (set MostrarArchivosDocumento to '1' first)
+--   21 OT (subtype 2) -> CER in table mode (set MostrarArchivosDocumento and tipoFuncionamiento to '1' first): print
+--      format kept as gen_archivo, its stored file plano.txt attached to the mail
 --   22 solicitud whose child 23 (OT) is not cancelled: cancel refused (cancelarDocumentoHijos)
 --   24 alquiler with reserved equipment 1: cancel refused (cancelarAlqEquiposReservados)
 -- Job 3: 26 OT, child of solicitud 25 (no other child): cancel 26 with chb_cancelaPadre, 25 is cancelled too
@@ -78,8 +79,8 @@ insert into rep_reporte_categoria (id_reporte, id_categoria, reporte_categoria) 
   (1, 1, 'OT'), (2, 1, 'OT'), (2, 1, 'COT'), (1, 2, 'COT');
 insert into gen_envioCorreo (envioCorreo_codigo, estrategia, id_estadotipodocumento, id_subTipoDocumento, id_reporte,
   adjuntarArchivo, correoAdicional, tabla) values
-  ('41', 1, 7, 2, 1, 1, 'ter_contacto|id_tercero=[id_tercero_cliente]', 'doc_documento'),
   ('42', 2, 6, 2, 0, 0, 'ter_sucursal|id_tercero=[id_tercero_cliente]', 'doc_documento'),
+  ('41', 1, 7, 2, 1, 1, 'ter_contacto|id_tercero=[id_tercero_cliente]', 'doc_documento'),
   ('43', 1, 15, 4, 2, 0, '', 'doc_documento'),
   ('51', 1, 7, 2, 2, 1, '', 'doc_documento'); -- not a 4x code: ignored
 
@@ -154,3 +155,5 @@ insert into equ_detalleAlquiler ([id_documento.alquiler], id_catalogo, id_equipo
   (24, 1, 1, 'RES', 0), (28, 1, 2, 'RES', 0), (30, 1, 1, 'ENT', 31), (30, 2, 0, 'ENT', 31), (32, 2, 0, 'ENT', 0),
   (32, 1, 1, 'ENT', 0);
 insert into cnt_visitaFija ([id_documento.ot]) values (27);
+insert into gen_archivo (archivo, tabla, idObjeto, descripcion, archivoBinario) values
+  ('plano.txt', 'documento', 21, 'Plano', cast('Plano de la obra' as blob));

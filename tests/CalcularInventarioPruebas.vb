@@ -1,0 +1,20 @@
+''' <summary>The jobs of the "calcular inventario" pop-up, through the document page.</summary>
+Public Class CalcularInventarioPruebas
+
+    <Fact>
+    Public Sub AbrirMuestraBodegaYExistencia()
+        Dim l_str As String = New Sitio(36, "calcularInventario").a_str_html
+        Assert.Contains("Principal A-4", l_str)
+        Assert.Contains("12.5", l_str)
+        Assert.Contains("No asignada", l_str)
+    End Sub
+
+    <Fact>
+    Public Sub AceptarGuardaElConteoYLaDiferencia()
+        Dim l_sit As New Sitio(36, "calcularInventario")
+        l_sit.f_str_enviar("bti_aceptar", "ctl02$txt_cantidadPlaneado", "10")
+        Assert.Equal("10", Sitio.f_obj_valor("select detalle from doc_itemDocumento where id_documento=36 and id_catalogo=6"))
+        Assert.Equal(2.0, Sitio.f_obj_valor("select cantidadPlaneado from doc_itemDocumento where id_documento=36 and id_catalogo=6"))
+    End Sub
+
+End Class
