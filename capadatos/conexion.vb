@@ -28,6 +28,14 @@ Namespace samm_datos
             Return l_cmd
         End Function
 
+        ''' <summary>
+        ''' SQL condition: the row's eid is one of the companies held by parameter @p&lt;n&gt;
+        ''' ("1" or "1,2"); an empty value lets every company through.
+        ''' </summary>
+        Public Shared Function f_str_condicionEmpresa(ByVal p_int_parametro As Integer) As String
+            Return "(@p{0}='' or instr(','||@p{0}||',', ','||eid||',')>0)".Replace("{0}", p_int_parametro.ToString())
+        End Function
+
         ''' <summary>Rows of a query.</summary>
         Public Shared Function f_dtt_consultar(ByVal p_str_sql As String, ByVal ParamArray p_obj_parametros() As Object) As DataTable
             Dim l_dtt As New DataTable

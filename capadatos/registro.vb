@@ -91,16 +91,9 @@ Namespace samm_datos
         ''' filter, order and columns are SQL written by the caller.
         ''' </summary>
         Protected Shared Function f_dtt_lista(ByVal p_str_tabla As String, ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_columnas As String, ByVal p_str_empresa As String) As DataTable
-            Dim l_str_sql As String = "select " & IIf(p_str_columnas = "", "*", p_str_columnas) & " from [view_" & p_str_tabla & "] where (" & IIf(p_str_filtro = "", "1=1", p_str_filtro) & ")"
-            Dim l_obj_empresas As New List(Of Object)
-            If p_str_empresa <> "" Then
-                For Each l_str As String In p_str_empresa.Split(","c)
-                    l_obj_empresas.Add(CInt(l_str))
-                Next
-                l_str_sql &= " and eid in (" & String.Join(",", Enumerable.Range(0, l_obj_empresas.Count).Select(Function(i) "@p" & i)) & ")"
-            End If
+            Dim l_str_sql As String = "select " & IIf(p_str_columnas = "", "*", p_str_columnas) & " from [view_" & p_str_tabla & "] where (" & IIf(p_str_filtro = "", "1=1", p_str_filtro) & ") and " & conexion.f_str_condicionEmpresa(0)
             If p_str_orden <> "" Then l_str_sql &= " order by " & p_str_orden
-            Return conexion.f_dtt_consultar(l_str_sql, l_obj_empresas.ToArray())
+            Return conexion.f_dtt_consultar(l_str_sql, p_str_empresa)
         End Function
 
     End Class

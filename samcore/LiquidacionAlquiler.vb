@@ -17,7 +17,7 @@ Friend Class LiquidacionAlquiler
 
     ''' <summary>The active details of the company ("1" or "1,2") that the document liquidated get [id_documento.liquidacion] = 0.</summary>
     Public Function f_str_cancelarLiquidacion(ByVal p_int_idDoc As Integer, ByVal p_int_idUsuario As Integer, ByVal p_str_empresa As String) As String Implements ILiquidacionAlquiler.f_str_cancelarLiquidacion
-        conexion.f_int_ejecutar("update equ_detalleAlquiler set [id_documento.liquidacion]=0 where active=1 and [id_documento.liquidacion]=@p0 and (@p1='' or instr(','||@p1||',', ','||eid||',')>0)", p_int_idDoc, p_str_empresa)
+        conexion.f_int_ejecutar("update equ_detalleAlquiler set [id_documento.liquidacion]=0 where active=1 and [id_documento.liquidacion]=@p0 and " & conexion.f_str_condicionEmpresa(1), p_int_idDoc, p_str_empresa)
         Return ""
     End Function
 End Class

@@ -7,7 +7,7 @@ Public Class Documento
 
     ''' <summary>The id of the active state with that code (ABI, APR, CER, CAN ...) of the document type for the company, or 0.</summary>
     Public Shared Function f_int_estadoDocumento(ByVal p_str_codigo As String, ByVal p_int_idTipo As Integer, ByVal p_str_empresa As String) As Integer
-        Dim l_dtt As DataTable = conexion.f_dtt_consultar("select id from doc_estadoTipoDocumento where active=1 and estadoTipoDocumento_codigo=@p0 and id_tipoDocumento=@p1 and " & f_str_condicionEmpresa(2) & " order by id", p_str_codigo, p_int_idTipo, p_str_empresa)
+        Dim l_dtt As DataTable = conexion.f_dtt_consultar("select id from doc_estadoTipoDocumento where active=1 and estadoTipoDocumento_codigo=@p0 and id_tipoDocumento=@p1 and " & conexion.f_str_condicionEmpresa(2) & " order by id", p_str_codigo, p_int_idTipo, p_str_empresa)
         Return If(l_dtt.Rows.Count = 0, 0, CInt(l_dtt.Rows(0)(0)))
     End Function
 

@@ -13,7 +13,7 @@ Public Class doc_Alquiler
     Public Shared Function f_dtt_docsEnAlquiler(ByVal p_int_idDoc As Integer, ByVal p_str_empresa As String) As DataTable
         Dim l_int_alquiler As Integer = 0
         f_bol_perteneceAUnAlquiler(p_int_idDoc, l_int_alquiler)
-        Return conexion.f_dtt_consultar("select * from doc_documento where active=1 and id<>@p0 and id in (select id_documento from equ_trazabilidad where active=1 and [id_documento.alquiler]=@p1 and @p1>0) and " & f_str_condicionEmpresa(2), p_int_idDoc, l_int_alquiler, p_str_empresa)
+        Return conexion.f_dtt_consultar("select * from doc_documento where active=1 and id<>@p0 and id in (select id_documento from equ_trazabilidad where active=1 and [id_documento.alquiler]=@p1 and @p1>0) and " & conexion.f_str_condicionEmpresa(2), p_int_idDoc, l_int_alquiler, p_str_empresa)
     End Function
 
     ''' <summary>
@@ -21,7 +21,7 @@ Public Class doc_Alquiler
     ''' p_bol_opcion is passed by the callers (False) and not read.
     ''' </summary>
     Public Shared Function f_str_eliminarEquipoReservado(ByVal p_int_idEquipo As Integer, ByVal p_int_idAlquiler As Integer, ByVal p_bol_opcion As Boolean, ByVal p_str_empresa As String, ByVal p_int_idUsuario As Integer, ByVal p_str_licencia As String) As String
-        conexion.f_int_ejecutar("update equ_detalleAlquiler set active=0 where active=1 and detallealquiler_codigo='RES' and [id_documento.alquiler]=@p0 and id_equipo=@p1 and " & f_str_condicionEmpresa(2), p_int_idAlquiler, p_int_idEquipo, p_str_empresa)
+        conexion.f_int_ejecutar("update equ_detalleAlquiler set active=0 where active=1 and detallealquiler_codigo='RES' and [id_documento.alquiler]=@p0 and id_equipo=@p1 and " & conexion.f_str_condicionEmpresa(2), p_int_idAlquiler, p_int_idEquipo, p_str_empresa)
         Return ""
     End Function
 

@@ -123,18 +123,9 @@ Public Class Componente
     ''' </summary>
     Public Shared Function f_dtt_estadosDocumentoActual(ByVal p_int_idDocumento As Integer, ByVal p_int_idUsuario As Integer, ByVal p_str_empresa As String, ByVal p_int_idRol As Integer) As DataTable
         Dim l_obj_doc As New capadatos.samm_datos.doc_documento(p_int_idDocumento, p_int_idUsuario)
-        Dim l_lst_valores As New List(Of Object) From {l_obj_doc.a_int_id_subtipoDocumento, l_obj_doc.a_int_id_estadoTipoDocumento, p_int_idRol}
-        Dim l_str_empresa As String = ""
-        If p_str_empresa <> "" Then
-            For Each l_str As String In p_str_empresa.Split(","c)
-                l_str_empresa &= IIf(l_str_empresa = "", "", ",") & "@p" & l_lst_valores.Count
-                l_lst_valores.Add(CInt(l_str))
-            Next
-            l_str_empresa = " and t.eid in (" & l_str_empresa & ")"
-        End If
         Return capadatos.samm_datos.conexion.f_dtt_consultar("select e.id, e.estadoTipoDocumento as estado, e.estadoTipoDocumento_codigo as codigo, e.color, e.orden, e.descripcion, e.afectaInventario, e.observacionesObligatorio, e.motivoObligatorio" &
             " from doc_estadoTipoDocumento e where e.active=1 and e.id in (select t.id_estadotipodocumento_destino from doc_estadotipodocumento_subtipodocumento t" &
-            " where t.active=1 and t.id_subtipoDocumento=@p0 and t.id_estadotipodocumento=@p1 and (t.id_rol=0 or t.id_rol=@p2)" & l_str_empresa & ") order by e.orden, e.id", l_lst_valores.ToArray())
+            " where t.active=1 and t.id_subtipoDocumento=@p0 and t.id_estadotipodocumento=@p1 and (t.id_rol=0 or t.id_rol=@p2) and " & capadatos.samm_datos.conexion.f_str_condicionEmpresa(3) & ") order by e.orden, e.id", l_obj_doc.a_int_id_subtipoDocumento, l_obj_doc.a_int_id_estadoTipoDocumento, p_int_idRol, p_str_empresa)
     End Function
 
     ''' <summary>True when every catalogue item of the document's parent is among the document's own items.</summary>
