@@ -12,7 +12,7 @@ Public Class CalcularInventarioPruebas
     <Fact>
     Public Sub AceptarGuardaElConteoYLaDiferencia()
         Dim l_sit As New Sitio(36, "calcularInventario")
-        l_sit.f_str_enviar("bti_aceptar", "ctl02$txt_cantidadPlaneado", "10")
+        Assert.Matches("lbl_conteoPrevio[^>]*>10<", l_sit.f_str_enviar("bti_aceptar", "ctl02$txt_cantidadPlaneado", "10"))
         Assert.Equal("10", Sitio.f_obj_valor("select detalle from doc_itemDocumento where id_documento=36 and id_catalogo=6"))
         Assert.Equal(2.0, Sitio.f_obj_valor("select cantidadPlaneado from doc_itemDocumento where id_documento=36 and id_catalogo=6"))
     End Sub
