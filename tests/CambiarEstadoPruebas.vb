@@ -24,6 +24,8 @@ Public Class CambiarEstadoPruebas
         Assert.Contains("ana@samm.test", l_str)
         Assert.Contains("carla@cliente1.test", l_str)
         Assert.Contains("Orden de trabajo", l_str)
+        Assert.DoesNotContain("_chb_cancelaPadre""", l_str)
+        Assert.Contains("_chb_cancelaPadre""", New Sitio(23, "cambiarEstado").a_str_html)
         Assert.Contains("4000", New Sitio(3, "cambiarEstado").a_str_html)
         Assert.DoesNotContain("_cbl_impresion""", New Sitio(1, "cambiarEstado", 2).a_str_html)
     End Sub
