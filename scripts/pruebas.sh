@@ -2,7 +2,7 @@
 # Builds everything and runs the tests: builds src/sammcomponentes.vbproj and tests/pruebas.vbproj, starts the site in
 # the background on a free port (scripts/iniciar.sh, a fresh src/App_Data/samm.db), runs the xunit
 # console runner under Mono from tests/, stops the site and exits with the runner's code.
-# The tests get SAMM_URL (the site's address) and SAMM_DB (the database file's absolute path).
+# The tests get SAMM_URL (the site's address); tests/App.config points them at src/App_Data/samm.db.
 set -uo pipefail
 raiz=$(cd "$(dirname "$0")/.." && pwd)
 cd "$raiz"
@@ -34,7 +34,7 @@ if ! grep -q '^Site:' "$tmp/sitio.log"; then
   echo "pruebas.sh: the site did not start:"; cat "$tmp/sitio.log"; exit 1
 fi
 
-export SAMM_URL=http://127.0.0.1:$puerto SAMM_DB=$raiz/src/App_Data/samm.db MONO_IOMAP=all
+export SAMM_URL=http://127.0.0.1:$puerto MONO_IOMAP=all
 (cd tests && mono "$runner" bin/pruebas.dll -xml "$tmp/resultado.xml")
 codigo=$?
 if [ -f "$tmp/resultado.xml" ]; then
