@@ -74,6 +74,7 @@ Public Class Componente
         For Each l_dtr As DataRow In l_dtt_filas.Rows
             l_dtt.Rows.Add(l_dtr("archivo"), samm_web.web.f_str_sitioWeb() & "/archivos/temp/" & l_dtr("archivo"), l_dtr("id"))
         Next
+        s_validarArchivosEnTemporal(l_dtt)
         Return l_dtt
     End Function
 

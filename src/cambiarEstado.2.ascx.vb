@@ -52,13 +52,13 @@ Partial Class controles_doc_pop_cambiarEstado
             End If
         ElseIf p_str_error.Contains("|") Then 'e.j 170421,88,1|18
             lbl_listadoDocumentos.Text = web.f_str_textoDesdeArchivoRecurso("res_etiquetas_doc", "documentosAfectados") & "<br/>" & f_str_documentosAfectados(p_str_error)
-            lbl_docPrincipal.Text = CInt(p_str_error.Split(",")(1).Split("|")(1))
+            lbl_docPrincipal.Text = CInt(p_str_error.Split("|")(1).Split(",")(0))
             tbl_actualizarDocumentos.Visible = True
         ElseIf p_str_error.Contains("$") Then 'e.j 30735584825$30735584825
             ' Before "$" is the main document and after it a comma list, e.g. "5$7,9" shows 5 and
             ' then 7 and 9 on separate lines.
             lbl_docPrincipal.Text = p_str_error.Split("$")(0)
-            lbl_listadoDocumentos.Text = web.f_str_textoDesdeArchivoRecurso("res_etiquetas_doc", "documentosAfectados") & p_str_error.Split("$")(1).Replace(",", "<br/>")
+            lbl_listadoDocumentos.Text = web.f_str_textoDesdeArchivoRecurso("res_etiquetas_doc", "documentosAfectados") & "<br/>" & p_str_error.Split("$")(1).Replace(",", "<br/>")
             tbl_actualizarDocumentos.Visible = True
         ElseIf p_str_error.Contains("/") Then
             ' The text before "/" is the resource key of the message.

@@ -376,9 +376,9 @@ Partial Public Class controles_doc_pop_cambiarEstado
             For Each li_Adjunto As ListItem In cbl_ItemsCotizacion.Items
                 If li_Adjunto.Selected = True Then
                     If (li_Adjunto.Value.IndexOf(f_str_sitioWeb()) <> -1) Then
-                        ' The file name is the text after the first hyphen and before any next
-                        ' one, e.g. "12-oferta.pdf" gives "oferta.pdf".
-                        arrRutasArchivosAdjuntos.Add(HttpContext.Current.Server.MapPath("../../archivos/temp/") & li_Adjunto.Text.Split("-")(1))
+                        ' The file name is the text after the first hyphen, e.g. "12-oferta-v2.pdf"
+                        ' gives "oferta-v2.pdf".
+                        arrRutasArchivosAdjuntos.Add(HttpContext.Current.Server.MapPath("../../archivos/temp/") & li_Adjunto.Text.Substring(li_Adjunto.Text.IndexOf("-") + 1))
                     Else
                         arrRutasArchivosAdjuntos.Add(HttpContext.Current.Server.MapPath(li_Adjunto.Value))
                     End If
@@ -477,7 +477,7 @@ Partial Public Class controles_doc_pop_cambiarEstado
                 If fecRemision = Nothing Or fecRemision = #1/1/1900# Then
                     fecRemision = Now()
                 End If
-                ifc_devolucion.f_str_devolverElementos(obj_documento.a_int_id, int_alquiler, fecRemision, f_int_usuarioActual, f_str_empresaActual, f_str_licencia(True))
+                str_mensaje = ifc_devolucion.f_str_devolverElementos(obj_documento.a_int_id, int_alquiler, fecRemision, f_int_usuarioActual, f_str_empresaActual, f_str_licencia(True))
             End If
         End If
         s_manejoDeMensajes(str_mensaje, obj_documento)

@@ -70,7 +70,7 @@ Partial Class controles_doc_pop_calcularInventario
             ' decimals. The stock is written into the script when the grid is bound. Commas become
             ' dots because JavaScript parseFloat only reads a dot. Example: typing 12.5 over a
             ' stock of 10 shows 2.50.
-            l_txt_cantidadPlaneado.Attributes("onkeyup") = "(function(e,o){var cf=Number.parseFloat(o.value).toFixed(2);var ex=Number.parseFloat(" & l_lbl_existencia.Text.Replace(",", ".") & ").toFixed(2);document.getElementById('" & l_lbl_cantidadAjuste.ClientID & "').innerHTML=Number.parseFloat(cf-ex).toFixed(2);return false;})(arguments[0],this);return false;"
+            l_txt_cantidadPlaneado.Attributes("onkeyup") = "(function(e,o){var cf=Number.parseFloat(o.value.replace(',','.')).toFixed(2);var ex=Number.parseFloat(" & l_lbl_existencia.Text.Replace(",", ".") & ").toFixed(2);document.getElementById('" & l_lbl_cantidadAjuste.ClientID & "').innerHTML=Number.parseFloat(cf-ex).toFixed(2);return false;})(arguments[0],this);return false;"
         Next
     End Sub
 
@@ -80,7 +80,7 @@ Partial Class controles_doc_pop_calcularInventario
         Dim l_lbl_cantidadPrevia As Label
         Dim l_lbl_existencia As Label
         Dim l_lbl_id As Label
-        Dim l_str_separadorDecimal As String = ","
+        Dim l_str_separadorDecimal As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         For Each l_grw_fila As GridViewRow In Me.grv_programacion.Rows
             l_txt_cantidadPlaneado = l_grw_fila.FindControl("txt_cantidadPlaneado")
             l_lbl_cantidadPrevia = l_grw_fila.FindControl("lbl_conteoPrevio")
@@ -94,7 +94,8 @@ Partial Class controles_doc_pop_calcularInventario
             l_doc_itemDocumento = New samm_datos.doc_itemDocumento(l_lbl_id.Text, samm_web.web.f_str_empresaActual)
             ' The typed count is kept as text in the detail field.
             l_doc_itemDocumento.a_str_detalle = l_txt_cantidadPlaneado.Text
-            l_doc_itemDocumento.a_dbl_cantidadPlaneado = Convert.ToDouble(l_txt_cantidadPlaneado.Text.Replace(".", l_str_separadorDecimal)) - Convert.ToDouble(l_lbl_existencia.Text.Replace(".", l_str_separadorDecimal))
+            ' Either "," or "." is read as the decimal separator; a cleared count plans no adjustment.
+            l_doc_itemDocumento.a_dbl_cantidadPlaneado = If(l_txt_cantidadPlaneado.Text.Trim() = "", 0, Convert.ToDouble(l_txt_cantidadPlaneado.Text.Replace(",", ".").Replace(".", l_str_separadorDecimal)) - Convert.ToDouble(l_lbl_existencia.Text.Replace(",", ".").Replace(".", l_str_separadorDecimal)))
             l_doc_itemDocumento.f_strActualizar(Nothing)
         Next
         ' Fires only after every changed row has been saved.

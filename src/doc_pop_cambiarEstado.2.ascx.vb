@@ -162,7 +162,7 @@ Partial Public Class controles_doc_pop_cambiarEstado
             l_dtt_datos = f_dtt_llenarTabla(l_dtt_datos, l_dtt_sucursal, web.f_str_textoDesdeArchivoRecurso("res_controles", "sucursal"))
 
 
-            l_dtt_ot = doc_documento_ot.f_dttdoc_documento_otes("id=" & l_doc_documento_ot.a_int_id, "", "[doc_documento_ot_documento_codigo] as contacto, email", web.f_str_empresaActual("ter_tercero"))
+            l_dtt_ot = doc_documento_ot.f_dttdoc_documento_otes("id=" & l_doc_documento_ot.a_int_id, "", "[doc_documento_ot_documento_codigo] as contacto, email", web.f_str_empresaActual("doc_documento_ot"))
             l_dtt_datos = f_dtt_llenarTabla(l_dtt_datos, l_dtt_ot, web.f_str_textoDesdeArchivoRecurso("res_tituloPagina", "forms_doc_documento_ot"))
 
         ElseIf l_doc_subtipodocumento.a_int_id_tipoDocumento = 3 Then 'requisicion
@@ -275,8 +275,9 @@ Partial Public Class controles_doc_pop_cambiarEstado
             l_lbl_correo = l_itm.FindControl("lbl_correo")
             l_table = l_itm.FindControl("tbl_correos")
             ' Clicking a recipient's table passes the alternate-address textbox and that label's
-            ' address to cambiarTexto. The address is placed between single quotes in the script.
-            l_table.Attributes("onclick") = "javascript:cambiarTexto(document.getElementById('" & txt_correosAlternativos.ClientID & "'), '" & l_lbl_correo.Text & "');"
+            ' address to cambiarTexto. The address, decoded from the label's markup, is escaped as a
+            ' script string.
+            l_table.Attributes("onclick") = "javascript:cambiarTexto(document.getElementById('" & txt_correosAlternativos.ClientID & "'), '" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.HtmlDecode(l_lbl_correo.Text)) & "');"
         Next
     End Sub
 

@@ -64,9 +64,9 @@ Partial Class controles_doc_pop_cambiarEstado
                 ' hdd_correosDefecto is copied into this script as it stands at render time, so
                 ' the loop above must finish building it first. onclick and onchange get the same
                 ' chain, so mouse and keyboard selection both refresh the mail controls.
-                drp_estados.Attributes("onclick") &= "javascript:ValidatorEnable(document.getElementById('" & rev_correosAlternativos.ClientID & "')," & "correoContenido(document.getElementById('" & drp_estados.ClientID & "'),'" & str_estados & "'));agregarCorreo('" & lbl_correos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & txt_correosAlternativos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & vlsFormulario.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & rbl_tipoTabla.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & span_adjuntar.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');correosPrecargados('" & Me.hdd_correosDefecto.Value & "', document.getElementById('" & Me.txt_correosAlternativos.ClientID & "'), document.getElementById('" & Me.drp_estados.ClientID & "'));agregarCorreo('" & Me.div_envios.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                drp_estados.Attributes("onclick") &= "javascript:ValidatorEnable(document.getElementById('" & rev_correosAlternativos.ClientID & "')," & "correoContenido(document.getElementById('" & drp_estados.ClientID & "'),'" & str_estados & "'));agregarCorreo('" & lbl_correos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & txt_correosAlternativos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & vlsFormulario.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & rbl_tipoTabla.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & span_adjuntar.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');correosPrecargados('" & System.Web.HttpUtility.JavaScriptStringEncode(Me.hdd_correosDefecto.Value) & "', document.getElementById('" & Me.txt_correosAlternativos.ClientID & "'), document.getElementById('" & Me.drp_estados.ClientID & "'));agregarCorreo('" & Me.div_envios.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
 
-                drp_estados.Attributes("onchange") &= "javascript:ValidatorEnable(document.getElementById('" & rev_correosAlternativos.ClientID & "')," & "correoContenido(document.getElementById('" & drp_estados.ClientID & "'),'" & str_estados & "'));agregarCorreo('" & lbl_correos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & txt_correosAlternativos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & vlsFormulario.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & rbl_tipoTabla.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');correosPrecargados('" & Me.hdd_correosDefecto.Value & "', document.getElementById('" & Me.txt_correosAlternativos.ClientID & "'), document.getElementById('" & Me.drp_estados.ClientID & "'));agregarCorreo('" & Me.div_envios.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                drp_estados.Attributes("onchange") &= "javascript:ValidatorEnable(document.getElementById('" & rev_correosAlternativos.ClientID & "')," & "correoContenido(document.getElementById('" & drp_estados.ClientID & "'),'" & str_estados & "'));agregarCorreo('" & lbl_correos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & txt_correosAlternativos.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & vlsFormulario.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');agregarCorreo('" & rbl_tipoTabla.ClientID & "','" & drp_estados.ClientID & "','" & str_estados & "');correosPrecargados('" & System.Web.HttpUtility.JavaScriptStringEncode(Me.hdd_correosDefecto.Value) & "', document.getElementById('" & Me.txt_correosAlternativos.ClientID & "'), document.getElementById('" & Me.drp_estados.ClientID & "'));agregarCorreo('" & Me.div_envios.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
 
                 'mostrar archivos adjuntos 
                 If bln_mostrar Then
@@ -95,29 +95,39 @@ Partial Class controles_doc_pop_cambiarEstado
                     If cbl_adjuntos.DataSource IsNot Nothing AndAlso CType(cbl_adjuntos.DataSource, DataTable).Rows.Count > 0 And bln_mostrar Then
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & chb_adjuntos.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & img_adjuntos.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & chb_adjuntos.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & img_adjuntos.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
 
                     End If
 
                     If cbl_adjuntosEquipo.DataSource IsNot Nothing AndAlso CType(cbl_adjuntosEquipo.DataSource, DataTable).Rows.Count > 0 And bln_mostrar Then
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & chb_adjuntosEquipo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & img_adjuntosEquipo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & chb_adjuntosEquipo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & img_adjuntosEquipo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
 
                     End If
 
                     If cbl_adjuntosModelo.DataSource IsNot Nothing AndAlso CType(cbl_adjuntosModelo.DataSource, DataTable).Rows.Count > 0 And bln_mostrar Then
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & chb_adjuntosModelo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & img_adjuntosModelo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & chb_adjuntosModelo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & img_adjuntosModelo.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
 
                     End If
 
                     If cbl_adjuntosFamilia.DataSource IsNot Nothing AndAlso CType(cbl_adjuntosFamilia.DataSource, DataTable).Rows.Count > 0 And bln_mostrar Then
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & chb_adjuntosFamilia.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & img_adjuntosFamilia.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & chb_adjuntosFamilia.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & img_adjuntosFamilia.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                     End If
 
                     If cbl_ItemsCotizacion.DataSource IsNot Nothing AndAlso CType(cbl_ItemsCotizacion.DataSource, DataTable).Rows.Count > 0 And bln_mostrar Then
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & chb_ItemsCotizacion.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                         drp_estados.Attributes("onclick") &= "agregarCorreo('" & img_ItemsCotizacion.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & chb_ItemsCotizacion.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
+                        drp_estados.Attributes("onchange") &= "agregarCorreo('" & img_ItemsCotizacion.ClientID & "','" & Me.drp_estados.ClientID & "','" & str_estados & "');"
                     End If
                 End If
                 'asignar visibilidad 

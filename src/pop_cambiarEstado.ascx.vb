@@ -110,7 +110,7 @@ Partial Class controles_doc_pop_cambiarEstado
 
         End If
         ' Runs on every click, whichever branch was taken, including a failed lock check or an
-        ' unchanged status. It leaves the document with no user in use.
+        ' unchanged status. It releases the document only when the current user holds it.
         s_desasignar(l_int_UsuarioAct)
     End Sub
 
@@ -135,8 +135,10 @@ Partial Class controles_doc_pop_cambiarEstado
     Public Sub s_desasignar(ByVal p_int As Integer)
         If Me.a_int_idRegistro <> 0 Then
             Dim l_obj_Doc As doc_documento = New doc_documento(Me.a_int_idRegistro, p_int)
-            l_obj_Doc.a_int_id_usuario_enUso = 0
-            l_obj_Doc.f_strActualizar(Nothing)
+            If l_obj_Doc.a_int_id_usuario_enUso = p_int Then
+                l_obj_Doc.a_int_id_usuario_enUso = 0
+                l_obj_Doc.f_strActualizar(Nothing)
+            End If
         End If
     End Sub
 

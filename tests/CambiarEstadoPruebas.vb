@@ -23,6 +23,9 @@ Public Class CambiarEstadoPruebas
         Assert.Contains("value=""3_8"">Cliente desiste<", l_str)
         Assert.Contains("ana@samm.test", l_str)
         Assert.Contains("carla@cliente1.test", l_str)
+        ' An address with an apostrophe is escaped in the default addresses and in the recipient's click.
+        Assert.Contains("diego.o\u0027neil@cliente1.test,", l_str)
+        Assert.Contains("diego.o\u0027neil@cliente1.test&#39;)", l_str)
         Assert.Contains("Orden de trabajo", l_str)
         Assert.DoesNotContain("_chb_cancelaPadre""", l_str)
         Assert.Contains("_chb_cancelaPadre""", New Sitio(23, "cambiarEstado").a_str_html)
@@ -42,6 +45,7 @@ Public Class CambiarEstadoPruebas
     Public Sub DocumentoEnUsoPorOtroNoCambia()
         Assert.Contains("en uso por otro usuario: Bruno Bodega", f_sit_cambiar(10, 6).a_str_html)
         Assert.Equal(5, f_int_estado(10))
+        Assert.Equal(2L, Sitio.f_obj_valor("select id_usuario_enUso from doc_documento where id=10"))
     End Sub
 
     <Fact>
@@ -109,11 +113,13 @@ Public Class CambiarEstadoPruebas
         capadatos.samm_datos.conexion.f_int_ejecutar("update gen_config set valor='1' where config in ('MostrarArchivosDocumento','tipoFuncionamiento')")
         Try
             f_sit_cambiar(21, 7, "chk_adjuntar", "on", "txt_correosAlternativos", "obra@cliente1.test", "cbl_adjuntos$0", "on")
+            f_sit_cambiar(2, 15, "txt_correosAlternativos", "compras@cliente1.test", "cbl_ItemsCotizacion$0", "on")
         Finally
             capadatos.samm_datos.conexion.f_int_ejecutar("update gen_config set valor='0' where config in ('MostrarArchivosDocumento','tipoFuncionamiento')")
         End Try
         Assert.Equal(1L, Sitio.f_obj_valor("select count(*) from gen_archivo where tabla='ot' and idObjeto=21 and length(archivoBinario)>0"))
         Assert.Contains("plano.txt", Directory.GetFiles(Path.Combine(a_str_src, "App_Data/correo")).Select(Function(f) File.ReadAllText(f)).Single(Function(c) c.Contains("obra@cliente1.test")))
+        Assert.Contains("guia-rapida.txt", Directory.GetFiles(Path.Combine(a_str_src, "App_Data/correo")).Select(Function(f) File.ReadAllText(f)).Single(Function(c) c.Contains("compras@cliente1.test")))
     End Sub
 
     <Fact>

@@ -6,7 +6,8 @@
 -- Document id -> purpose (each test gets its own document):
 -- Job 1, open the pop-up
 --   1  OT (subtype 2, mail rules 41/42): states, recipients, default addresses, print formats, attachment lists
---   2  cotizacion (type 4): reply-to = the advisor (user 2); equipment 1 and item files
+--   2  cotizacion (type 4): reply-to = the advisor (user 2); equipment 1 and item files (table mode: guia-rapida.txt of
+--      item 2, attached when 2 goes to CER 15 in the test of doc 21)
 --   3  entrada in USD: exchange-rate row with the currency's rate (editable for role 1 only)
 --   4  solicitud: APR not offered      5 contrato: APR and CER not offered      6 capacidad: CER not offered
 --   7  remision: CER offered to role 1 only (transition with id_rol 1)
@@ -89,7 +90,7 @@ insert into ter_tercero (id, tercero, email) values (1, 'Cliente Uno SA', 'clien
   (2, 'Proveedor Dos', 'ventas@proveedor2.test'), (3, 'Transportes Tres', 'envios@transportes3.test');
 insert into ter_sucursal (id, sucursal, email, id_tercero) values (1, 'Sede Norte', 'norte@cliente1.test', 1);
 insert into ter_contacto (id, contacto, email, id_tercero, accesoActivo, id_usuario) values
-  (1, 'Carla Cliente', 'carla@cliente1.test', 1, 0, 3), (2, 'Diego Sede', 'diego@cliente1.test', 1, 0, 0),
+  (1, 'Carla Cliente', 'carla@cliente1.test', 1, 0, 3), (2, 'Diego Sede', 'diego.o''neil@cliente1.test', 1, 0, 0),
   (3, 'Elena Activa', 'elena@cliente1.test', 1, 1, 0), (4, 'Paula Proveedor', 'paula@proveedor2.test', 2, 0, 4);
 insert into ter_contacto_sucursal (id_contacto, id_sucursal) values (2, 1), (3, 1);
 
@@ -156,4 +157,5 @@ insert into equ_detalleAlquiler ([id_documento.alquiler], id_catalogo, id_equipo
   (32, 1, 1, 'ENT', 0);
 insert into cnt_visitaFija ([id_documento.ot]) values (27);
 insert into gen_archivo (archivo, tabla, idObjeto, descripcion, archivoBinario) values
-  ('plano.txt', 'documento', 21, 'Plano', cast('Plano de la obra' as blob));
+  ('plano.txt', 'documento', 21, 'Plano', cast('Plano de la obra' as blob)),
+  ('guia-rapida.txt', 'cat_catalogo_repuesto', 2, 'Guia', cast('Guia del filtro' as blob));
