@@ -8,10 +8,6 @@ raiz=$(cd "$(dirname "$0")/.." && pwd)
 cd "$raiz"
 
 dotnet build src/sammcomponentes.vbproj -nologo -v q || exit 1
-if [ ! -f tests/pruebas.vbproj ]; then
-  echo "pruebas.sh: no tests/pruebas.vbproj yet; the build passed, no test was run"
-  exit 0
-fi
 dotnet build tests/pruebas.vbproj -nologo -v q || exit 1
 paquetes=${NUGET_PACKAGES:-$(dotnet nuget locals global-packages --list | sed 's/^global-packages: *//')}
 runner=$paquetes/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe

@@ -4,7 +4,7 @@
 -- States: state id = (type id - 1) * 4 + 1 ABI, 2 APR, 3 CER, 4 CAN (OT: 5..8, entrada: 17..20, salida: 21..24).
 --
 -- Document id -> purpose (each test gets its own document):
--- Job 1, open the pop-up
+-- Opening the pop-up
 --   1  OT (subtype 2, mail rules 41/42): states, recipients, default addresses, print formats, attachment lists
 --   2  cotizacion (type 4): reply-to = the advisor (user 2); equipment 1 and item files (table mode: guia-rapida.txt of
 --      item 2, attached when 2 goes to CER 15 in the test of doc 21)
@@ -12,7 +12,7 @@
 --   4  solicitud: APR not offered      5 contrato: APR and CER not offered      6 capacidad: CER not offered
 --   7  remision: CER offered to role 1 only (transition with id_rol 1)
 --   8  OT with items 2 and 5, parent of 9;  9 entrada subtype 12 of OT 8 lacking item 5: elementosNoIncluidosOT
--- Job 2, change the state
+-- Changing the state
 --   10 OT held by user 2 (usuarioEnUso)       11 solicitud: open "11|1" and accept the same state (cambioEstado)
 --   12 requisicion -> CAN (12) needs a reason  13 requisicion -> APR (10) needs notes
 --   14 entrada -> CER adds 3 to item 2 in warehouse 2 (4 -> 7); its activity item is not stock
@@ -25,14 +25,14 @@
 --      format kept as gen_archivo, its stored file plano.txt attached to the mail
 --   22 solicitud whose child 23 (OT) is not cancelled: cancel refused (cancelarDocumentoHijos)
 --   24 alquiler with reserved equipment 1: cancel refused (cancelarAlqEquiposReservados)
--- Job 3: 26 OT, child of solicitud 25 (no other child): cancel 26 with chb_cancelaPadre, 25 is cancelled too
--- Job 4, rentals
+-- Cancelling the parent too: 26 OT, child of solicitud 25 (no other child): cancel 26 with chb_cancelaPadre, 25 is cancelled too
+-- Rentals
 --   27 OT with a fixed visit: cancel with chk_visita, the visit no longer points at it
 --   29 OT (equipment 2) in alquiler 28 (RES of equipment 2): cancel with chk_alquiler, the reservation goes
 --   31 cotizacion (type 4) in alquiler 30 that liquidated its two details: CAN frees them
 --   33 entrada (credit note) in alquiler 32, item 2: CER returns the ENT detail of item 2 (not that of item 1)
--- Job 5: 35 entrada, parent requisicion 34 in ABI: CER answers "35,34|35"; Actualizar moves 34 to CER (11)
--- Jobs 7, 8: 36 inventory count: item 6 (stock 8, wh 1), item 7 (stock 12.5, wh 2), activity item 4 (no stock),
+-- Affected documents: 35 entrada, parent requisicion 34 in ABI: CER answers "35,34|35"; Actualizar moves 34 to CER (11)
+-- Inventory count: 36, item 6 (stock 8, wh 1), item 7 (stock 12.5, wh 2), activity item 4 (no stock),
 --   item 7 without warehouse (stock row of warehouse 0: "No asignada")
 
 insert into seg_perfil (id, perfil, paraCliente) values (1, 'Interno', 0), (2, 'Cliente', 1);
