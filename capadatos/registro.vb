@@ -49,10 +49,9 @@ Namespace samm_datos
         ''' <summary>Saves every property on the row of its id. Returns "" when done, else the error.</summary>
         Public Function f_strActualizar(ByVal p_trn As DbTransaction) As String
             Try
-                Dim l_lst As List(Of PropertyInfo) = f_pro_columnas(f_dcc_columnasTabla())
                 Dim l_str_sql As String = ""
                 Dim l_obj_valores As New List(Of Object)
-                For Each l_pro As PropertyInfo In l_lst
+                For Each l_pro As PropertyInfo In f_pro_columnas(f_dcc_columnasTabla())
                     If f_str_columna(l_pro) = "id" Then Continue For
                     l_str_sql &= IIf(l_str_sql = "", "", ",") & "[" & f_str_columna(l_pro) & "]=@p" & l_obj_valores.Count
                     l_obj_valores.Add(l_pro.GetValue(Me, Nothing))
