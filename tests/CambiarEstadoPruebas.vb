@@ -16,6 +16,11 @@ Public Class CambiarEstadoPruebas
 
     Private Shared ReadOnly Property a_str_src As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../src/")
 
+    ''' <summary>The one mail of the pickup folder that went to that address.</summary>
+    Private Shared Function f_str_correoA(ByVal p_str_direccion As String) As String
+        Return Directory.GetFiles(Path.Combine(a_str_src, "App_Data/correo")).Select(Function(f) File.ReadAllText(f)).Single(Function(c) c.Contains(p_str_direccion))
+    End Function
+
     <Fact>
     Public Sub AbrirMuestraEstadosMotivosCorreosYFormatos()
         Dim l_str As String = New Sitio(1, "cambiarEstado").a_str_html
@@ -104,8 +109,7 @@ Public Class CambiarEstadoPruebas
         f_sit_cambiar(20, 7, "txt_correosAlternativos", "jefe@cliente1.test")
         Dim l_str_archivos() As String = Directory.GetFiles(Path.Combine(a_str_src, "archivos/ot/20"))
         Assert.Single(l_str_archivos)
-        Dim l_str_correo As String = Directory.GetFiles(Path.Combine(a_str_src, "App_Data/correo")).Select(Function(f) File.ReadAllText(f)).Single(Function(c) c.Contains("jefe@cliente1.test"))
-        Assert.Contains(Path.GetFileName(l_str_archivos(0)), l_str_correo)
+        Assert.Contains(Path.GetFileName(l_str_archivos(0)), f_str_correoA("jefe@cliente1.test"))
     End Sub
 
     <Fact>
@@ -118,8 +122,8 @@ Public Class CambiarEstadoPruebas
             capadatos.samm_datos.conexion.f_int_ejecutar("update gen_config set valor='0' where config in ('MostrarArchivosDocumento','tipoFuncionamiento')")
         End Try
         Assert.Equal(1L, Sitio.f_obj_valor("select count(*) from gen_archivo where tabla='ot' and idObjeto=21 and length(archivoBinario)>0"))
-        Assert.Contains("plano.txt", Directory.GetFiles(Path.Combine(a_str_src, "App_Data/correo")).Select(Function(f) File.ReadAllText(f)).Single(Function(c) c.Contains("obra@cliente1.test")))
-        Assert.Contains("guia-rapida.txt", Directory.GetFiles(Path.Combine(a_str_src, "App_Data/correo")).Select(Function(f) File.ReadAllText(f)).Single(Function(c) c.Contains("compras@cliente1.test")))
+        Assert.Contains("plano.txt", f_str_correoA("obra@cliente1.test"))
+        Assert.Contains("guia-rapida.txt", f_str_correoA("compras@cliente1.test"))
     End Sub
 
     <Fact>
